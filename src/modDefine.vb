@@ -205,6 +205,26 @@ Module modDefine
     Public Const TYPE_CH_PLAN_CN2935_W As Short = &H18
     Public Const TYPE_CH_PLAN_U1438 As Short = &H19
 
+    ''' <summary>
+    ''' Destination of a device, as CheckDestination reads it. Each value is the TYPE_CH_PLAN_ code of
+    ''' its channel plan, so WriteDestinationType can be handed to ReadResource.
+    ''' </summary>
+    Public Enum Destination_ID
+        _DEST_3338 = TYPE_CH_PLAN_CE3338
+        _DEST_4248 = TYPE_CH_PLAN_CE4248
+        _DEST_5157 = TYPE_CH_PLAN_CE5157
+        _DEST_6267 = TYPE_CH_PLAN_CE6267
+        _DEST_W_2148 = TYPE_CH_PLAN_CE2148
+        _DEST_1424 = TYPE_CH_PLAN_U1424
+        _DEST_3040 = TYPE_CH_PLAN_U3040
+        _DEST_4250 = TYPE_CH_PLAN_U4250
+        _DEST_W_1450 = TYPE_CH_PLAN_U1450
+        _DEST_1234 = TYPE_CH_PLAN_J1234B
+        _DEST_2935 = TYPE_CH_PLAN_CN2935
+        _DEST_WH = TYPE_CH_PLAN_J_WL_WM_WH
+        _DEST_WHG = TYPE_CH_PLAN_J_WH_B_1_2G
+    End Enum
+
     '-----< Channel List  >------------------------------------------------------------
     Public Const CH_PLAN_CE21 As Short = &H31
     Public Const CH_PLAN_CE24 As Short = &H32

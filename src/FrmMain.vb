@@ -26,6 +26,14 @@ Public Class FrmMain
         Tl_Gui_Version_Job()
     End Sub
 
+    Private Sub GUIDetailVersionToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles GUIDetailVersionToolStripMenuItem.Click
+        Tl_Gui_Detail_Version_Job()
+    End Sub
+
+    Private Sub VERSIONToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles VERSIONToolStripMenuItem.Click
+        Tl_Version_Job()
+    End Sub
+
     ''''''''''''''''''''''''''''''
     '
     ' UPDATE

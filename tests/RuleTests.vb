@@ -5,6 +5,7 @@ Public Class RuleTests
 
     Const MSG_IP_TEXT = "Please confirm ZALMENEX-R03D which you input."
     Const MSG_TARGET_TEXT = "Please identify connection between ZALMENEX-R03D and PC."
+    Const MSG_BOOT_TEXT = "ZALMENEX-R03D may work in Boot Mode. "
 
     <Fact>
     Public Sub IpAddress_IsReadAsFourThreeDigitOctets()
@@ -25,6 +26,49 @@ Public Class RuleTests
 
         Assert.StartsWith(message, RunToMessage(click))
         Assert.True(form.BtnUpdate.Enabled)
+    End Sub
+
+    <Fact>
+    Public Sub Jobs_OfADeviceThatClosesBeforeItsReplyIsWhole_EndWithTheirMessage()
+        Dim form As FrmMain = ShowMain("127.000.000.004")
+        Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Parse("127.0.0.4"), 50005)
+        Dim stuck As Boolean = False
+        ' A job that does not see the close would never end: well before a read could time out,
+        ' the watchdog marks it stuck and closes the connection.
+        Dim watchdog As New Timer With {.Interval = TCP_RCV_TIMEOUT \ 2}
+        AddHandler watchdog.Tick, Sub()
+                                      stuck = True
+                                      DisconnectTarget()
+                                  End Sub
+        ' VERSION's request gets a header that announces 6 bytes and 2 of them, UPDATE's nothing;
+        ' then the device closes.
+        Dim device As New Threading.Thread(
+            Sub()
+                Try
+                    For Each sent As Integer In {6, 0}
+                        Using client As Net.Sockets.TcpClient = listener.AcceptTcpClient()
+                            Dim request(6) As Byte          ' head, CMD_ and check sum: no data
+                            Dim got As Integer = 0
+                            Do While got < request.Length
+                                got += client.GetStream().Read(request, got, request.Length - got)
+                            Loop
+                            client.GetStream().Write(New Byte() {PACKET_KIND, request(1), 0, 6, request(4), E_CMD_RET.E_ACK}, 0, sent)
+                        End Using
+                    Next
+                Catch ex As Exception
+                End Try
+            End Sub) With {.IsBackground = True}
+        listener.Start()
+        device.Start()
+        watchdog.Start()
+        Try
+            Assert.StartsWith(MSG_BOOT_TEXT, RunToMessage(AddressOf form.VERSIONToolStripMenuItem.PerformClick))
+            Assert.StartsWith(MSG_TARGET_TEXT, RunToMessage(AddressOf form.BtnUpdate.PerformClick))
+            Assert.False(stuck)
+        Finally
+            watchdog.Stop()
+            listener.Stop()
+        End Try
     End Sub
 
     <Fact>
@@ -53,7 +97,7 @@ Public Class RuleTests
         Assert.True(CmdMainCpuEnterSelfProgram())
         DisconnectTarget()
         Try
-            Assert.StartsWith("ZALMENEX-R03D may work in Boot Mode. ", RunToMessage(AddressOf form.VERSIONToolStripMenuItem.PerformClick))
+            Assert.StartsWith(MSG_BOOT_TEXT, RunToMessage(AddressOf form.VERSIONToolStripMenuItem.PerformClick))
         Finally
             Assert.True(ConnectTarget())
             CmdMainCpuRebootRequest()

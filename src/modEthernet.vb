@@ -145,7 +145,6 @@ Module modEthernet
                                 ' The header too can arrive in pieces: each read goes on
                                 ' where the last one stopped.
                                 rcvSize = .Read(pRcvData, rcvCounter, GET_RCV_SIZE - rcvCounter)
-                                If (rcvSize = 0) Then GoTo [CATCH] ' closed by the target
                                 rcvCounter = rcvCounter + rcvSize
                                 If (rcvCounter = GET_RCV_SIZE) Then
                                     ' Example: bytes 2 and 3 of &H01 and &H04 give 1 * 256 + 4 =
@@ -161,17 +160,17 @@ Module modEthernet
                                 ' A read can return fewer bytes than asked, so reading repeats
                                 ' until exactly dataSize bytes have arrived. With dataSize 0 the
                                 ' first read asks for nothing and the loop ends with pRcvSize = 4.
-                                ' A read of nothing before that means the target closed the
-                                ' connection, which ends with False.
                                 rcvCounter = rcvCounter + rcvSize
                                 If (rcvCounter = dataSize) Then
                                     '-----------------------------------------------------
                                     pRcvSize = 4 + dataSize
                                     Exit Do
                                 End If
-                                If (rcvSize = 0) Then GoTo [CATCH]
 
                         End Select
+                        ' A read of nothing before the reply is whole: the target closed the
+                        ' connection.
+                        If (rcvSize = 0) Then GoTo [CATCH]
                     Loop
                 End With
             Catch ex As Exception

@@ -90,7 +90,7 @@ Module modUpdate
         End If
 
         '6.verify FPGAConfig
-        If verifyData(1, ptWriteData, ptVerifyData, str) <> True Then
+        If verifyData(VERIFY_FPGA, ptWriteData, ptVerifyData, str) <> True Then
             Return False
         End If
 
@@ -126,7 +126,7 @@ Catch_Err:
 
         ' New pages appended below get the same data bound as the buffer sized by the caller.
         dataSize = UBound(ptData(UBound(ptData)).data)
-        ptData(0).size = 256
+        ptData(0).size = CFG_PAGE_SIZE
 
         For i = 0 To UBound(strFile)
             ' Lets the window repaint while long files are parsed.
@@ -151,7 +151,7 @@ Catch_Err:
                         AddressPointer = AddressPointer + 1
 
                         'Fill File Data Buffer for every 256 bytes
-                        If AddressPointer = 256 Then
+                        If AddressPointer = CFG_PAGE_SIZE Then
                             AddressPointer = 0
                             ' Address is still the address of the byte just stored, because it is
                             ' incremented below. Subtracting 255 gives the page start: segment 1,
@@ -170,7 +170,7 @@ Catch_Err:
                             ' page waiting for the next bytes.
                             ReDim Preserve ptData(UBound(ptData) + 1)
                             ReDim Preserve ptData(UBound(ptData)).data(dataSize)
-                            ptData(UBound(ptData)).size = 256
+                            ptData(UBound(ptData)).size = CFG_PAGE_SIZE
                         End If
 
                         Address = Address + 1
@@ -221,8 +221,8 @@ Catch_Err:
 
 
         Call SetProgressBarValue(0)
-        Call ControlBarStyleProgressBar(1)
-        Call PutProgressBarMsg(msg_str & Chr(13) & Chr(10) & "Erasing old data ...")
+        Call ControlBarStyleProgressBar(STYLE_BLOCKS)
+        Call PutProgressBarMsg(msg_str & vbCrLf & UPDATE_MSG_ERASE)
 
         ' The flash type is read again just before the bulk erase; if that read fails, nothing is
         ' erased.
@@ -251,8 +251,8 @@ Catch_Err:
 
 
         Call SetProgressBarValue(0)
-        Call ControlBarStyleProgressBar(1)
-        Call PutProgressBarMsg(msg_str & Chr(13) & Chr(10) & "Writing update data ...")
+        Call ControlBarStyleProgressBar(STYLE_BLOCKS)
+        Call PutProgressBarMsg(msg_str & vbCrLf & UPDATE_MSG_WRITE)
 
         For i = 0 To UBound(tWriteData)
             My.Application.DoEvents()
@@ -279,8 +279,8 @@ Catch_Err:
 
 
         Call SetProgressBarValue(0)
-        Call ControlBarStyleProgressBar(1)
-        Call PutProgressBarMsg(msg_str & Chr(13) & Chr(10) & "Reading update data ...")
+        Call ControlBarStyleProgressBar(STYLE_BLOCKS)
+        Call PutProgressBarMsg(msg_str & vbCrLf & UPDATE_MSG_READ)
 
         For i = 0 To UBound(ptReadData)
             My.Application.DoEvents()
@@ -333,7 +333,8 @@ Catch_Err:
     End Function
 
     ''' <summary>
-    ''' Updates the remote CPU flash from resource 3: parse, erase, write, read back, verify.
+    ''' Updates the remote CPU flash from the TYPE_RM_CPU image: parse, erase, write, read back,
+    ''' verify.
     ''' </summary>
     Public Function Update_Rm_CPU() As Boolean
 
@@ -348,7 +349,7 @@ Catch_Err:
 
 
         '0.read ROM file
-        If ReadResource(3, strFile) <> True Then
+        If ReadResource(TYPE_RM_CPU, strFile) <> True Then
             Return False
         End If
 
@@ -383,7 +384,7 @@ Catch_Err:
         End If
 
         '5.verify Remote CPU ROM
-        If verifyData(2, ptWriteData, ptVerifyData, "Remote CPU Update :") <> True Then
+        If verifyData(VERIFY_RM_CPU, ptWriteData, ptVerifyData, UPDATE_MSG_TYPE_RM_CPU) <> True Then
             Return False
         End If
         Return True
@@ -414,7 +415,7 @@ Catch_Err:
         On Error GoTo Catch_Err
 
         dataSize = UBound(ptData(UBound(ptData)).data)
-        ptData(0).size = 256
+        ptData(0).size = RM_CPU_PAGE_SIZE
 
         For i = 0 To UBound(strFile)
             Command = strFile(i)
@@ -437,7 +438,7 @@ Catch_Err:
                         Do While UBound(ptData) < Write10base \ &H100
                             ReDim Preserve ptData(UBound(ptData) + 1)
                             ReDim Preserve ptData(UBound(ptData)).data(dataSize)
-                            ptData(UBound(ptData)).size = 256
+                            ptData(UBound(ptData)).size = RM_CPU_PAGE_SIZE
 
                             For j = 0 To &HFF
                                 ptData(UBound(ptData)).data(j) = 255
@@ -464,8 +465,8 @@ Catch_Err:
 
 
         Call SetProgressBarValue(0)
-        Call ControlBarStyleProgressBar(1)
-        Call PutProgressBarMsg("Remote CPU Update :" & Chr(13) & Chr(10) & "Erasing old data ...")
+        Call ControlBarStyleProgressBar(STYLE_BLOCKS)
+        Call PutProgressBarMsg(UPDATE_MSG_TYPE_RM_CPU & vbCrLf & UPDATE_MSG_ERASE)
 
         If CmdRmCpuTypeRead() <> True Then
             Return False
@@ -496,8 +497,8 @@ Catch_Err:
 
 
         Call SetProgressBarValue(0)
-        Call ControlBarStyleProgressBar(1)
-        Call PutProgressBarMsg("Remote CPU Update :" & Chr(13) & Chr(10) & "Writing update data ...")
+        Call ControlBarStyleProgressBar(STYLE_BLOCKS)
+        Call PutProgressBarMsg(UPDATE_MSG_TYPE_RM_CPU & vbCrLf & UPDATE_MSG_WRITE)
 
         For i = 0 To UBound(tWriteData)
             My.Application.DoEvents()
@@ -521,8 +522,8 @@ Catch_Err:
 
 
         Call SetProgressBarValue(0)
-        Call ControlBarStyleProgressBar(1)
-        Call PutProgressBarMsg("Remote CPU Update :" & Chr(13) & Chr(10) & "Reading update data ...")
+        Call ControlBarStyleProgressBar(STYLE_BLOCKS)
+        Call PutProgressBarMsg(UPDATE_MSG_TYPE_RM_CPU & vbCrLf & UPDATE_MSG_READ)
 
         For i = 0 To UBound(ptReadData)
             My.Application.DoEvents()
@@ -588,7 +589,7 @@ Catch_Err:
         End If
 
         '4.verify Channel plan ROM
-        If verifyData(3, ptWriteData, ptVerifyData, "Channel plan Update :") <> True Then
+        If verifyData(VERIFY_CH_PLAN, ptWriteData, ptVerifyData, UPDATE_MSG_TYPE_CH_PLAN) <> True Then
             Return False
         End If
 
@@ -620,7 +621,7 @@ Catch_Err:
         On Error GoTo Catch_Err
 
         dataSize = UBound(ptData(UBound(ptData)).data)
-        ptData(0).size = 32
+        ptData(0).size = RX_EEPROM_PAGE_SIZE
 
         For i = 0 To UBound(strFile)
             command = strFile(i)
@@ -645,7 +646,7 @@ Catch_Err:
                         TempData(AddressPointer) = CShort("&H" & Mid(command, (10 + k * 2), 2))
                         AddressPointer = AddressPointer + 1
                         'Fill File Data Buffer for every 32 bytes
-                        If AddressPointer = 32 Then
+                        If AddressPointer = RX_EEPROM_PAGE_SIZE Then
 
                             AddressPointer = 0
                             ' Example: last byte &H061F gives &H061F - 31 = &H0600.
@@ -659,7 +660,7 @@ Catch_Err:
 
                             ReDim Preserve ptData(UBound(ptData) + 1)
                             ReDim Preserve ptData(UBound(ptData)).data(dataSize)
-                            ptData(UBound(ptData)).size = 32
+                            ptData(UBound(ptData)).size = RX_EEPROM_PAGE_SIZE
 
                         End If
 
@@ -702,8 +703,8 @@ Catch_Err:
         On Error GoTo Catch_Err
 
         Call SetProgressBarValue(0)
-        Call ControlBarStyleProgressBar(1)
-        Call PutProgressBarMsg("Channel plan Update :" & Chr(13) & Chr(10) & "Writing update data ...")
+        Call ControlBarStyleProgressBar(STYLE_BLOCKS)
+        Call PutProgressBarMsg(UPDATE_MSG_TYPE_CH_PLAN & vbCrLf & UPDATE_MSG_WRITE)
 
         For i = 0 To UBound(tWriteData)
             My.Application.DoEvents()
@@ -728,8 +729,8 @@ Catch_Err:
 
 
         Call SetProgressBarValue(0)
-        Call ControlBarStyleProgressBar(1)
-        Call PutProgressBarMsg("Channel plan Update :" & Chr(13) & Chr(10) & "Reading update data ...")
+        Call ControlBarStyleProgressBar(STYLE_BLOCKS)
+        Call PutProgressBarMsg(UPDATE_MSG_TYPE_CH_PLAN & vbCrLf & UPDATE_MSG_READ)
 
         For i = 0 To UBound(ptReadData)
             My.Application.DoEvents()
@@ -746,8 +747,8 @@ Catch_Err:
     End Function
 
     ''' <summary>
-    ''' Updates the main CPU flash from resource 0 using 1024-byte pages: parse, sector erase,
-    ''' write, read back, verify.
+    ''' Updates the main CPU flash from the TYPE_MAIN_CPU image using 1024-byte pages: parse, sector
+    ''' erase, write, read back, verify.
     ''' </summary>
     Public Function Update_MainCPU() As Boolean
 
@@ -759,7 +760,7 @@ Catch_Err:
 
 
         '0.read main cpu file
-        If ReadResource(0, strFile) <> True Then
+        If ReadResource(TYPE_MAIN_CPU, strFile) <> True Then
             Return False
         End If
         '1.make MAIN CPU data
@@ -797,7 +798,7 @@ Catch_Err:
         End If
 
         '5.verify MAIN CPU Flash
-        If verifyData(0, ptWriteData, ptVerifyData, "MAIN CPU Update :") <> True Then
+        If verifyData(VERIFY_MAIN_CPU, ptWriteData, ptVerifyData, UPDATE_MSG_TYPE_MAIN_CPU) <> True Then
             Return False
         End If
 
@@ -828,7 +829,7 @@ Catch_Err:
         On Error GoTo Catch_Err
 
         dataSize = UBound(ptData(UBound(ptData)).data)
-        ptData(0).size = 1024
+        ptData(0).size = MAIN_CPU_PAGE_SIZE
 
         For i = 0 To UBound(strFile)
             command = strFile(i)
@@ -844,7 +845,7 @@ Catch_Err:
                     setaddress = CUInt("&H" & Mid(command, 4, 4))
                     ' Only the record's first address is tested; the bytes of an accepted record
                     ' are all stored.
-                    If ((SegmentBaseAddress * 65536) + setaddress) < &H20000 Or ((SegmentBaseAddress * 65536) + setaddress) > &HFFFFF Then
+                    If ((SegmentBaseAddress * 65536) + setaddress) < APL_START_ADDRESS Or ((SegmentBaseAddress * 65536) + setaddress) > APL_END_ADDRESS Then
                         Continue For
                     End If
                     ' The low 10 offset bits are the position inside the 1024-byte page.
@@ -853,7 +854,7 @@ Catch_Err:
                         TempData(AddressPointer) = CShort("&H" & Mid(command, (10 + k * 2), 2))
                         AddressPointer = AddressPointer + 1
                         'Fill File Data Buffer for every 1024 bytes
-                        If AddressPointer = 1024 Then
+                        If AddressPointer = MAIN_CPU_PAGE_SIZE Then
                             AddressPointer = 0
                             ' Example: segment 2, last byte &H03FF gives &H20000 + &H3FF - 1023 =
                             ' &H20000.
@@ -865,7 +866,7 @@ Catch_Err:
                             Next
                             ReDim Preserve ptData(UBound(ptData) + 1)
                             ReDim Preserve ptData(UBound(ptData)).data(dataSize)
-                            ptData(UBound(ptData)).size = 1024
+                            ptData(UBound(ptData)).size = MAIN_CPU_PAGE_SIZE
                         End If
                         setaddress = setaddress + 1
                     Next
@@ -892,17 +893,17 @@ Catch_Err:
         On Error GoTo Catch_Err
 
         Call SetProgressBarValue(0)
-        Call ControlBarStyleProgressBar(1)
-        Call PutProgressBarMsg("MAIN CPU Update :" & Chr(13) & Chr(10) & "Erasing old data ...")
+        Call ControlBarStyleProgressBar(STYLE_BLOCKS)
+        Call PutProgressBarMsg(UPDATE_MSG_TYPE_MAIN_CPU & vbCrLf & UPDATE_MSG_ERASE)
 
         ' This erases sectors &H20 to &HFF, 224 erases, and stops at the first failure.
-        For i = &H20 To &HFF
+        For i = START_SECTOR_AREA To END_SECTOR_AREA
             My.Application.DoEvents()
             If CmdMainCpuFlashSectorErase(i) <> True Then
                 Return False
             End If
-            ' Progress runs from 0 at sector &H20 to 100 at &HFF: (i - 32) / 223 * 100.
-            Call SetProgressBarValue(((i - 32) / 223) * 100)
+            ' Progress runs from 0 at sector &H20 to 100 at &HFF.
+            Call SetProgressBarValue(((i - START_SECTOR_AREA) / 223) * 100)
         Next
 
         Return True
@@ -919,8 +920,8 @@ Catch_Err:
 
 
         Call SetProgressBarValue(0)
-        Call ControlBarStyleProgressBar(1)
-        Call PutProgressBarMsg("MAIN CPU Update :" & Chr(13) & Chr(10) & "Writing update data ...")
+        Call ControlBarStyleProgressBar(STYLE_BLOCKS)
+        Call PutProgressBarMsg(UPDATE_MSG_TYPE_MAIN_CPU & vbCrLf & UPDATE_MSG_WRITE)
 
         For i = 0 To UBound(tWriteData)
             My.Application.DoEvents()
@@ -945,8 +946,8 @@ Catch_Err:
 
 
         Call SetProgressBarValue(0)
-        Call ControlBarStyleProgressBar(1)
-        Call PutProgressBarMsg("MAIN CPU Update :" & Chr(13) & Chr(10) & "Reading update data ...")
+        Call ControlBarStyleProgressBar(STYLE_BLOCKS)
+        Call PutProgressBarMsg(UPDATE_MSG_TYPE_MAIN_CPU & vbCrLf & UPDATE_MSG_READ)
 
         For i = 0 To UBound(ptReadData)
             My.Application.DoEvents()
@@ -975,8 +976,8 @@ Catch_Err:
         On Error GoTo Catch_Err
 
         Call SetProgressBarValue(0)
-        Call ControlBarStyleProgressBar(1)
-        Call PutProgressBarMsg(msg_str & Chr(13) & Chr(10) & "Verifying update data ...")
+        Call ControlBarStyleProgressBar(STYLE_BLOCKS)
+        Call PutProgressBarMsg(msg_str & vbCrLf & UPDATE_MSG_VERIFY)
 
         For i = 0 To UBound(tWriteData)
             ' The address is checked before the bytes, so a page read from the wrong place fails

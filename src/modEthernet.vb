@@ -56,7 +56,7 @@ Module modEthernet
                             GoTo [CATCH]
                         Else
                             i = i + 1
-                            Call SoftWait(1)           ' wait
+                            Call SoftWait(WAIT_2SEC)   ' wait
                         End If
                     End If
                 Catch ex As Exception
@@ -163,7 +163,7 @@ Module modEthernet
                                 rcvCounter = rcvCounter + rcvSize
                                 If (rcvCounter = dataSize) Then
                                     '-----------------------------------------------------
-                                    pRcvSize = 4 + dataSize
+                                    pRcvSize = GET_RCV_SIZE + dataSize
                                     Exit Do
                                 End If
 

@@ -241,7 +241,7 @@ ErrorExit:
         Next
         Dim strVer As String
         strVer = Mid(str, 12, 2)
-        If strVer = "RX" Then
+        If strVer = strTargetKind Then
             chkData = True
         Else
             chkData = False
@@ -269,16 +269,16 @@ ErrorExit:
 
         getData = dataArray(0).data(0)
 
-        If (getData = &H76) Then
+        If (getData = CH_PLAN_WL_WM_WH_2) Then
             pIntType = modDefine.Destination_ID._DEST_WH
             ret = True
-        ElseIf (getData = &H74) Then
+        ElseIf (getData = CH_PLAN_WH_B_1_2G) Then
             pIntType = modDefine.Destination_ID._DEST_WHG
             ret = True
-        ElseIf (getData = &H91) Then
+        ElseIf (getData = CH_PLAN_U1438) Then
             pIntType = modDefine.Destination_ID._DEST_W_1450
             ret = True
-        ElseIf (getData = &H3A) Then
+        ElseIf (getData = CH_PLAN_CE2151) Then
             pIntType = modDefine.Destination_ID._DEST_W_2148
             ret = True
         Else

@@ -5,7 +5,7 @@ Module modToolStrip
     End Sub
 
     Sub Tl_Gui_Version_Job()
-        SubMsg(0)
+        SubMsg(MSG_GUI_VERSION)
     End Sub
 
     Sub Tl_Gui_Detail_Version_Job()

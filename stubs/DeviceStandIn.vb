@@ -34,7 +34,7 @@ Module modDeviceStandIn
         Dim i As Integer
         Dim listener As TcpListener
 
-        rxEeprom(&H620) = &H76
+        rxEeprom(&H620) = CH_PLAN_WL_WM_WH_2
         For i = 0 To args.Length - 1
             Select Case args(i)
                 Case "--plan"

@@ -12,10 +12,8 @@ Module modMsg
         Dim strMsg As String
         Dim strTitle As String
         Dim msgtype As MsgBoxStyle
-        Dim destination As String
 
         strMsg = ""
-        destination = ""
         ' Any exception, including one from GetDestination, skips the message box and returns
         ' False.
         On Error GoTo [CATCH]
@@ -79,8 +77,7 @@ Module modMsg
                 strMsg += "GUI Version: " + STR_GUI_VERSION + vbCrLf + vbCrLf
                 strMsg += "Date: " + STR_DATE + vbCrLf + vbCrLf
                 strMsg += "Destination: "
-                destination = GetDestination()
-                strMsg += destination
+                strMsg += GetDestination()
                 msgtype = MsgBoxStyle.OkOnly
 
         End Select

@@ -142,9 +142,7 @@ ErrorExit:
 
         TrimIp = strIP01 & "." & strIP02 & "." & strIP03 & "." & strIP04
 
-        Dim RetTrimIp As String
-        RetTrimIp = TrimIp
-        Return RetTrimIp
+        Return TrimIp
     End Function
 
     ''' <summary>
@@ -183,9 +181,7 @@ ErrorExit:
 
     Sub InitForm()
 
-        Dim Title As String
-        Title = TargetInfo.strTarget & " Updater(Version.1.30)"
-        FrmMain.Text = Title
+        FrmMain.Text = TargetInfo.strTarget & " Updater(Version.1.30)"
 
     End Sub
 
@@ -360,9 +356,7 @@ ErrorExit:
     ''' Matches by process name only, so any process with the same executable name counts.
     ''' </summary>
     Function PrevInstance() As Boolean
-        Dim strProcesses As String  ' Store all processes.
         Dim strAppName As String    ' Store all application name
-        Dim intAppPrev As Integer   ' Store number of previous instance
 
         ' Initialize strAppName.
         strAppName = Diagnostics.Process.GetCurrentProcess.ProcessName

@@ -14,9 +14,6 @@ Module modUpdate
         Dim ptWriteData(0) As modDefine.T_DATA
         Dim ptVerifyData(0) As modDefine.T_DATA
 
-        Dim tWriteData(0) As modDefine.T_DATA
-        Dim tReadData(0) As modDefine.T_DATA
-
         Dim dataSize As Integer
         Dim i As Integer
         Dim j As Integer
@@ -132,7 +129,7 @@ Catch_Err:
             ' Lets the window repaint while long files are parsed.
             My.Application.DoEvents()
             command = strFile(i)
-            RecordType = CShort("&H" & Mid((command), 8, 2))
+            RecordType = CShort("&H" & Mid(command, 8, 2))
             Select Case RecordType
                 Case 4
                     SegmentBaseAddress = CInt("&H" & Mid(command, 10, 4))
@@ -156,7 +153,7 @@ Catch_Err:
                             ' Address is still the address of the byte just stored, because it is
                             ' incremented below. Subtracting 255 gives the page start: segment 1,
                             ' last byte &H12FF gives &H10000 + &H12FF - 255 = &H11200.
-                            l = CInt(((SegmentBaseAddress * 65536) + Address - 255))
+                            l = (SegmentBaseAddress * 65536) + Address - 255
                             ptData(UBound(ptData)).address = l
 
                             For j = 0 To UBound(TempData)
@@ -183,7 +180,7 @@ Catch_Err:
                     ' &H1235 - &H35 = &H1200. If the data ended exactly on a page boundary,
                     ' AddressPointer is 0 and the waiting element gets the next page address with
                     ' all bytes 255.
-                    l = CInt(((SegmentBaseAddress * 65536) + Address - AddressPointer))
+                    l = (SegmentBaseAddress * 65536) + Address - AddressPointer
                     ptData(UBound(ptData)).address = l
 
                     For j = 0 To UBound(TempData)
@@ -299,10 +296,6 @@ Catch_Err:
 
     Public Function Select_Config_Flash(ByVal Target As Byte) As Boolean
 
-        Dim strFile() As String = Nothing
-        Dim ptWriteData(0) As modDefine.T_DATA
-        Dim ptVerifyData(0) As modDefine.T_DATA
-
         On Error GoTo Catch_Err
 
 
@@ -339,8 +332,8 @@ Catch_Err:
     Public Function Update_Rm_CPU() As Boolean
 
         Dim strFile() As String = Nothing
-        Dim ptWriteData((0)) As modDefine.T_DATA
-        Dim ptVerifyData((0)) As modDefine.T_DATA
+        Dim ptWriteData(0) As modDefine.T_DATA
+        Dim ptVerifyData(0) As modDefine.T_DATA
         Dim j As Integer
         Dim dataSize As Integer
 
@@ -419,7 +412,7 @@ Catch_Err:
 
         For i = 0 To UBound(strFile)
             Command = strFile(i)
-            RecordType = CShort("&H" & Mid((Command), 8, 2))
+            RecordType = CShort("&H" & Mid(Command, 8, 2))
 
             Select Case RecordType
                 Case 2
@@ -548,7 +541,7 @@ Catch_Err:
 
         Dim strFile() As String = Nothing
         Dim ptWriteData(0) As modDefine.T_DATA
-        Dim ptVerifyData((0)) As modDefine.T_DATA
+        Dim ptVerifyData(0) As modDefine.T_DATA
         Dim j As Integer
         Dim dataSize As Integer
 
@@ -625,7 +618,7 @@ Catch_Err:
 
         For i = 0 To UBound(strFile)
             command = strFile(i)
-            RecordType = CShort("&H" & Mid((command), 8, 2))
+            RecordType = CShort("&H" & Mid(command, 8, 2))
 
             Select Case RecordType
                 Case 4
@@ -650,7 +643,7 @@ Catch_Err:
 
                             AddressPointer = 0
                             ' Example: last byte &H061F gives &H061F - 31 = &H0600.
-                            l = CInt(((SegmentBaseAddress * 65536) + Address - 31))
+                            l = (SegmentBaseAddress * 65536) + Address - 31
                             ptData(UBound(ptData)).address = l
 
                             For j = 0 To UBound(TempData)
@@ -668,7 +661,7 @@ Catch_Err:
 
                     Next
                 Case 1
-                    l = CInt(((SegmentBaseAddress * 65536) + Address - AddressPointer))
+                    l = (SegmentBaseAddress * 65536) + Address - AddressPointer
                     ptData(UBound(ptData)).address = l
                     For j = 0 To UBound(TempData)
                         ptData(UBound(ptData)).data(j) = CByte(TempData(j))
@@ -833,7 +826,7 @@ Catch_Err:
 
         For i = 0 To UBound(strFile)
             command = strFile(i)
-            RecordType = CShort("&H" & Mid((command), 8, 2))
+            RecordType = CShort("&H" & Mid(command, 8, 2))
 
             Select Case RecordType
                 Case 4

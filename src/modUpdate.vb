@@ -6,9 +6,9 @@ Module modUpdate
     ''' Updates the FPGA configuration flash chosen by Target. Order: select the flash, parse the
     ''' hex resource into 256-byte pages, swap bit order, erase, write, read back, verify. It
     ''' returns False at the first failing step, and any run-time error also ends in False through
-    ''' Catch_Err. str prefixes every progress message.
+    ''' Catch_Err. msg_str prefixes every progress message.
     ''' </summary>
-    Public Function Update_FPGA(ByRef Target As Byte, ByRef file As Short, ByRef str As String) As Boolean
+    Public Function Update_FPGA(ByRef Target As Byte, ByRef type As Short, ByRef msg_str As String) As Boolean
 
         Dim strFile() As String = Nothing
         Dim ptWriteData(0) As modDefine.T_DATA
@@ -32,7 +32,7 @@ Module modUpdate
         End If
 
         '0.read HEX file
-        If ReadResource(file, strFile) <> True Then
+        If ReadResource(type, strFile) <> True Then
             Return False
         End If
 
@@ -72,22 +72,22 @@ Module modUpdate
 
         ' Erasing happens only after the whole file has been parsed and swapped, so a bad hex file
         ' fails before the flash is touched.
-        If eraseFpgaCfg(str) <> True Then
+        If eraseFpgaCfg(msg_str) <> True Then
             Return False
         End If
 
         '4.write FPGAConfig
-        If writeFpgaCfg(ptWriteData, str) <> True Then
+        If writeFpgaCfg(ptWriteData, msg_str) <> True Then
             Return False
         End If
 
         '5.read FPGAConfig
-        If readFpgaCfg(ptVerifyData, str) <> True Then
+        If readFpgaCfg(ptVerifyData, msg_str) <> True Then
             Return False
         End If
 
         '6.verify FPGAConfig
-        If verifyData(VERIFY_FPGA, ptWriteData, ptVerifyData, str) <> True Then
+        If verifyData(VERIFY_FPGA, ptWriteData, ptVerifyData, msg_str) <> True Then
             Return False
         End If
 
@@ -399,7 +399,7 @@ Catch_Err:
 
         Dim RecordLength As Short
         Dim SegmentBaseAddress As Integer
-        Dim Write10base As Integer
+        Dim WriteAddress As Integer
         Dim TempData(255) As Short
         Dim RecordType As Short
         Dim dataSize As Integer
@@ -421,14 +421,14 @@ Catch_Err:
 
                 Case 0
                     RecordLength = CShort("&H" & Mid(Command, 2, 2))
-                    Write10base = CInt("&H" & Mid(Command, 4, 4)) + SegmentBaseAddress
+                    WriteAddress = CInt("&H" & Mid(Command, 4, 4)) + SegmentBaseAddress
 
                     For k = 0 To RecordLength - 1
-                        ' Pages are added until index Write10base \ 256 exists. Element n
+                        ' Pages are added until index WriteAddress \ 256 exists. Element n
                         ' therefore always covers n*256 to n*256+255, the array is contiguous from
                         ' address 0, and records may arrive in any address order. Pages created
                         ' here start as all 255; element 0 keeps the buffer the caller passed in.
-                        Do While UBound(ptData) < Write10base \ &H100
+                        Do While UBound(ptData) < WriteAddress \ &H100
                             ReDim Preserve ptData(UBound(ptData) + 1)
                             ReDim Preserve ptData(UBound(ptData)).data(dataSize)
                             ptData(UBound(ptData)).size = RM_CPU_PAGE_SIZE
@@ -440,8 +440,8 @@ Catch_Err:
                             ptData(UBound(ptData)).address = UBound(ptData) * &H100
                         Loop
                         ' Example: absolute address &H10010 goes to page &H100, byte &H10.
-                        ptData(Write10base \ &H100).data(Write10base Mod &H100) = CShort("&H" & Mid(Command, (10 + k * 2), 2))
-                        Write10base = Write10base + 1
+                        ptData(WriteAddress \ &H100).data(WriteAddress Mod &H100) = CShort("&H" & Mid(Command, (10 + k * 2), 2))
+                        WriteAddress = WriteAddress + 1
                     Next
             End Select
 
